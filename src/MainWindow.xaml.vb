@@ -116,6 +116,15 @@ Class MainWindow
         Next a
         Return listabase64
     End Function
+    Friend Shared Function Encriptar(ByVal texto As String) As String
+        Dim tripleDES As New TripleDESCryptoServiceProvider
+        Dim md5 As New MD5CryptoServiceProvider
+        tripleDES.Key = md5.ComputeHash(System.Text.Encoding.ASCII.GetBytes(Contraseña))
+        tripleDES.Mode = CipherMode.ECB
+        Dim encriptador As ICryptoTransform = tripleDES.CreateEncryptor
+        Dim byteBuff As Byte() = System.Text.Encoding.ASCII.GetBytes(texto)
+        Return Convert.ToBase64String(encriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length))
+    End Function
     Private Sub ListBox1_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles ListBox1.SelectionChanged
         On Error Resume Next
         Dim nombres As List(Of String) = ConvertirStringArrayAList(File.ReadAllLines("C:\ProgramData\SVDPW\SSN.dorveren"))
