@@ -18,7 +18,7 @@ Class MainWindow
 
     End Sub
     Sub UpdatePasswords()
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\SampleDev\DORVEREN Password Protect", "First Runned", "OK")
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect", "First Runned", "OK")
         Dim primera As Boolean = Not File.Exists("C:\ProgramData\SVDPW\SSN.dorveren")
         If primera = True Then
             MsgBox("Welcome to DORVEREN Password Protect! This application save all of your passwords in Base64. To add a password click on Add a password button.", MsgBoxStyle.Information, ":P")

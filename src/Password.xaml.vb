@@ -19,14 +19,14 @@ Public Class Password
         Dim Passwort As String
 
         Do
-            Passwort = InputBox((My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleDev\DORVEREN Password Protect", "Question", "")).ToString.Replace("System.Windows.Controls.ComboBoxItem:", "") & "?", "Answer this question without CAPITAL letters!")
+            Passwort = InputBox((My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect", "Question", "")).ToString.Replace("System.Windows.Controls.ComboBoxItem:", "") & "?", "Answer this question without CAPITAL letters!")
             If Passwort <> "" Then Exit Do
             MsgBox("Please insert the answer for this question!", MsgBoxStyle.Information, ":P")
         Loop
 
-        If Passwort = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleDev\DORVEREN Password Protect", "Answer", "").ToString.ToLower Then
+        If Passwort = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect", "Answer", "").ToString.ToLower Then
             MsgBox("Your new master password: " & MasterPassword, MsgBoxStyle.Exclamation, "Change the master password if you want")
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\SampleDev\DORVEREN Password Protect\", "Password", MasterPassword)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect\", "Password", MasterPassword)
 
         Else
 
@@ -48,7 +48,7 @@ Public Class Password
 
     Private Sub Button1_Click(sender As Object, e As RoutedEventArgs) Handles Button1.Click
 
-        If (PasswordBox1.Password = Convert.ToString(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleDev\DORVEREN Password Protect\", "Password", ""))) Then
+        If (PasswordBox1.Password = Convert.ToString(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect\", "Password", ""))) Then
             Me.Hide()
             Dim MainWindow = New MainWindow
             MainWindow.Show()
@@ -64,7 +64,7 @@ Public Class Password
 
     Private Sub PasswordBox1_KeyDown(sender As Object, e As KeyEventArgs) Handles PasswordBox1.KeyDown
         If e.Key = Key.Return Then
-            If (PasswordBox1.Password = Convert.ToString(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleDev\DORVEREN Password Protect\", "Password", ""))) Then
+            If (PasswordBox1.Password = Convert.ToString(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect\", "Password", ""))) Then
                 Me.Hide()
                 Dim MainWindow = New MainWindow
                 MainWindow.Show()
