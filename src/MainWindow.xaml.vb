@@ -64,19 +64,23 @@ Class MainWindow
         Me.Hide()
     End Sub
     Sub DeleteSelected()
-        Dim sw As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSN.dorveren")
-        sw.WriteLine("", ListBox1.SelectedIndex)
-        sw.Close()
-        Dim sw1 As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSU.dorveren")
-        sw1.WriteLine("", ListBox1.SelectedIndex)
-        sw1.Close()
-        Dim sw2 As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSP.dorveren")
-        sw2.WriteLine("", ListBox1.SelectedIndex)
-        sw2.Close()
-        Dim sw3 As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSD.dorveren")
-        sw3.WriteLine("", ListBox1.SelectedIndex)
-        sw3.Close()
+        If ListBox1.SelectedIndex = -1 Or Not File.Exists("C:\ProgramData\SVDPW\SSN.dorveren") Then Exit Sub
+        CambiarLinea("C:\ProgramData\SVDPW\SSN.dorveren", Nothing)
+        CambiarLinea("C:\ProgramData\SVDPW\SSU.dorveren", Nothing)
+        CambiarLinea("C:\ProgramData\SVDPW\SSP.dorveren", Nothing)
+        CambiarLinea("C:\ProgramData\SVDPW\SSD.dorveren", Nothing)
+        ListBox1.Items.RemoveAt(ListBox1.SelectedIndex)
 
+    End Sub
+    ' Sets line SelectedIndex of the file to linea, or removes that line when linea is Nothing.
+    Sub CambiarLinea(ByVal archivo As String, ByVal linea As String)
+        Dim lineas As List(Of String) = ConvertirStringArrayAList(File.ReadAllLines(archivo))
+        If linea Is Nothing Then
+            lineas.RemoveAt(ListBox1.SelectedIndex)
+        Else
+            lineas(ListBox1.SelectedIndex) = linea
+        End If
+        File.WriteAllLines(archivo, lineas)
     End Sub
     Private Sub MenuClick3(sender As System.Object, e As RoutedEventArgs) Handles AboutMenuItem.Click
         Me.Hide()
@@ -145,18 +149,11 @@ Class MainWindow
         Me.Hide()
     End Sub
     Sub Guardar()
-        Dim sw As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSN.dorveren")
-        sw.WriteLine(TextBox1.Text, ListBox1.SelectedIndex)
-        sw.Close()
-        Dim sw1 As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSU.dorveren")
-        sw1.WriteLine(TextBox2.Text, ListBox1.SelectedIndex)
-        sw1.Close()
-        Dim sw2 As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSP.dorveren")
-        sw2.WriteLine(TextBox3.Text, ListBox1.SelectedIndex)
-        sw2.Close()
-        Dim sw3 As StreamWriter = File.AppendText("C:\ProgramData\SVDPW\SSD.dorveren")
-        sw3.WriteLine(TextBox4.Text, ListBox1.SelectedIndex)
-        sw3.Close()
+        If ListBox1.SelectedIndex = -1 Or Not File.Exists("C:\ProgramData\SVDPW\SSN.dorveren") Then Exit Sub
+        CambiarLinea("C:\ProgramData\SVDPW\SSN.dorveren", Encriptar(TextBox1.Text))
+        CambiarLinea("C:\ProgramData\SVDPW\SSU.dorveren", Encriptar(TextBox2.Text))
+        CambiarLinea("C:\ProgramData\SVDPW\SSP.dorveren", Encriptar(TextBox3.Text))
+        CambiarLinea("C:\ProgramData\SVDPW\SSD.dorveren", Encriptar(TextBox4.Text))
     End Sub
     Private Sub Button3_Click(sender As System.Object, e As RoutedEventArgs) Handles Button3.Click
         Guardar()
@@ -191,6 +188,7 @@ Class MainWindow
             Dim result As MsgBoxResult = MsgBox("Do you want to save the changes of the text?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, ":P")
             If result = MsgBoxResult.Yes Then
                 Guardar()
+                End
             Else
                 End
             End If
