@@ -15,7 +15,7 @@ Public Class Password
         SmtpServer.Host = "smtp.live.com"
 
         Dim MPasswort As RNGCryptoServiceProvider = New RNGCryptoServiceProvider()
-        Dim MasterPassword As String = SecureNext(MPasswort, 400) & SecureNext(MPasswort, 400)
+        Dim MasterPassword As String = SecureNext(MPasswort, Integer.MaxValue) & SecureNext(MPasswort, Integer.MaxValue)
         Dim Passwort As String
 
         Do
