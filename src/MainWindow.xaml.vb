@@ -31,7 +31,7 @@ Class MainWindow
             Dim byteBuff As Byte()
             While sr.EndOfStream = False
                 byteBuff = Convert.FromBase64String(sr.ReadLine())
-                ListBox1.Items.Add(System.Text.Encoding.ASCII.GetString(desencriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length)))
+                ListBox1.Items.Add(System.Text.Encoding.UTF8.GetString(desencriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length)))
             End While
 
             sr.Close()
@@ -116,7 +116,7 @@ Class MainWindow
             DES.Mode = CipherMode.ECB
             Dim desencriptador As ICryptoTransform = DES.CreateDecryptor
             byteBuff = Convert.FromBase64String(a)
-            listabase64.Add(System.Text.Encoding.ASCII.GetString(desencriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length)))
+            listabase64.Add(System.Text.Encoding.UTF8.GetString(desencriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length)))
         Next a
         Return listabase64
     End Function
@@ -126,7 +126,7 @@ Class MainWindow
         tripleDES.Key = md5.ComputeHash(System.Text.Encoding.ASCII.GetBytes(Contraseña))
         tripleDES.Mode = CipherMode.ECB
         Dim encriptador As ICryptoTransform = tripleDES.CreateEncryptor
-        Dim byteBuff As Byte() = System.Text.Encoding.ASCII.GetBytes(texto)
+        Dim byteBuff As Byte() = System.Text.Encoding.UTF8.GetBytes(texto)
         Return Convert.ToBase64String(encriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length))
     End Function
     Private Sub ListBox1_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles ListBox1.SelectionChanged
