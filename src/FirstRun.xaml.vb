@@ -29,7 +29,7 @@ ByVal hwnd As Integer) As Integer
 
 
     Private Sub Button2_Click(sender As Object, e As RoutedEventArgs) Handles Button2.Click
-        End
+        Me.Close()
     End Sub
 
     Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded

@@ -58,6 +58,10 @@ Public Class Password
 
     End Sub
 
+    Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+        End
+    End Sub
+
     Private Sub PasswordBox1_PasswordChanged(sender As Object, e As RoutedEventArgs) Handles PasswordBox1.PasswordChanged
 
     End Sub
