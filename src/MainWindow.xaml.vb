@@ -58,7 +58,7 @@ Class MainWindow
     Private Sub ExitClick(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles ExitMenuItem.Click
         End
     End Sub
-    Private Sub MenuClick1(sender As System.Object, e As RoutedEventArgs) Handles AddNewPassItem.Click
+    Private Sub AddNewPassItem_Click(sender As System.Object, e As RoutedEventArgs) Handles AddNewPassItem.Click
         Dim pass As New NewPassword()
         pass.Show()
         Me.Hide()
@@ -82,16 +82,16 @@ Class MainWindow
         End If
         File.WriteAllLines(archivo, lineas)
     End Sub
-    Private Sub MenuClick3(sender As System.Object, e As RoutedEventArgs) Handles AboutMenuItem.Click
+    Private Sub AboutMenuItem_Click(sender As System.Object, e As RoutedEventArgs) Handles AboutMenuItem.Click
         Me.Hide()
         Dim adw As New AcercaDe()
         adw.Show()
     End Sub
-    Private Sub MenuClick5(sender As System.Object, e As RoutedEventArgs) Handles DeleteSelectedMenu.Click
+    Private Sub DeleteSelectedMenu_Click(sender As System.Object, e As RoutedEventArgs) Handles DeleteSelectedMenu.Click
         DeleteSelected()
     End Sub
 
-    Private Sub MenuClick4(sender As System.Object, e As RoutedEventArgs) Handles ChangePassword.Click
+    Private Sub ChangePassword_Click(sender As System.Object, e As RoutedEventArgs) Handles ChangePassword.Click
         Me.Hide()
         Dim cmp As New ChangeMasterPassword()
         cmp.Show()
