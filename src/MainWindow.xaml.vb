@@ -47,7 +47,7 @@ Class MainWindow
 
     End Sub
 
-    Private Sub Label2_CLick(sender As System.Object, e As System.EventArgs) Handles Label2.MouseDown
+    Private Sub Label2_MouseDown(sender As System.Object, e As System.EventArgs) Handles Label2.MouseDown
 
     End Sub
 
@@ -161,22 +161,22 @@ Class MainWindow
         Button3.Visibility = Windows.Visibility.Hidden
     End Sub
 
-    Private Sub TextBox1_TextChanged(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox1.KeyDown
+    Private Sub TextBox1_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox1.KeyDown
         Button3.Visibility = Windows.Visibility.Visible
         Guardado = False
     End Sub
 
-    Private Sub TextBox2_TextChanged(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox2.KeyDown
+    Private Sub TextBox2_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox2.KeyDown
         Button3.Visibility = Windows.Visibility.Visible
         Guardado = False
     End Sub
 
-    Private Sub TextBox3_TextChanged(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox3.KeyDown
+    Private Sub TextBox3_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox3.KeyDown
         Button3.Visibility = Windows.Visibility.Visible
         Guardado = False
     End Sub
 
-    Private Sub TextBox4_TextChanged(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox4.KeyDown
+    Private Sub TextBox4_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles TextBox4.KeyDown
         Button3.Visibility = Windows.Visibility.Visible
         Guardado = False
     End Sub
