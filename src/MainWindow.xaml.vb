@@ -108,17 +108,17 @@ Class MainWindow
         Next
         Return list_name
     End Function
-    Function ConvertirListaUnicodeABase64(ByVal lista As List(Of String)) As List(Of String)
-        Dim listabase64 As New List(Of String)
+    Function DesencriptarLista(ByVal lista As List(Of String)) As List(Of String)
+        Dim textos As New List(Of String)
         For Each a As String In lista
             Dim byteBuff As Byte()
             DES.Key = Hash.ComputeHash(System.Text.Encoding.ASCII.GetBytes(Contraseña))
             DES.Mode = CipherMode.ECB
             Dim desencriptador As ICryptoTransform = DES.CreateDecryptor
             byteBuff = Convert.FromBase64String(a)
-            listabase64.Add(System.Text.Encoding.UTF8.GetString(desencriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length)))
+            textos.Add(System.Text.Encoding.UTF8.GetString(desencriptador.TransformFinalBlock(byteBuff, 0, byteBuff.Length)))
         Next a
-        Return listabase64
+        Return textos
     End Function
     Friend Shared Function Encriptar(ByVal texto As String) As String
         Dim tripleDES As New TripleDESCryptoServiceProvider
@@ -137,10 +137,10 @@ Class MainWindow
         Dim notes As List(Of String) = ConvertirStringArrayAList(File.ReadAllLines("C:\ProgramData\SVDPW\SSD.dorveren"))
 
 
-        TextBox1.Text = ConvertirListaUnicodeABase64(nombres)(ListBox1.SelectedIndex)
-        TextBox2.Text = ConvertirListaUnicodeABase64(usuarios)(ListBox1.SelectedIndex)
-        TextBox3.Text = ConvertirListaUnicodeABase64(passwords)(ListBox1.SelectedIndex)
-        TextBox4.Text = ConvertirListaUnicodeABase64(notes)(ListBox1.SelectedIndex)
+        TextBox1.Text = DesencriptarLista(nombres)(ListBox1.SelectedIndex)
+        TextBox2.Text = DesencriptarLista(usuarios)(ListBox1.SelectedIndex)
+        TextBox3.Text = DesencriptarLista(passwords)(ListBox1.SelectedIndex)
+        TextBox4.Text = DesencriptarLista(notes)(ListBox1.SelectedIndex)
     End Sub
 
     Private Sub Button1_Click(sender As System.Object, e As RoutedEventArgs) Handles Button1.Click
