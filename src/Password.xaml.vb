@@ -14,17 +14,17 @@ Public Class Password
         Dim SmtpServer As New SmtpClient()
         SmtpServer.Host = "smtp.live.com"
 
-        Dim MPasswort As RNGCryptoServiceProvider = New RNGCryptoServiceProvider()
-        Dim MasterPassword As String = SecureNext(MPasswort, Integer.MaxValue) & SecureNext(MPasswort, Integer.MaxValue)
-        Dim Passwort As String
+        Dim RandomGenerator As RNGCryptoServiceProvider = New RNGCryptoServiceProvider()
+        Dim MasterPassword As String = SecureNext(RandomGenerator, Integer.MaxValue) & SecureNext(RandomGenerator, Integer.MaxValue)
+        Dim Answer As String
 
         Do
-            Passwort = InputBox((My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect", "Question", "")).ToString.Replace("System.Windows.Controls.ComboBoxItem:", "") & "?", "Answer this question without CAPITAL letters!")
-            If Passwort <> "" Then Exit Do
+            Answer = InputBox((My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect", "Question", "")).ToString.Replace("System.Windows.Controls.ComboBoxItem:", "") & "?", "Answer this question without CAPITAL letters!")
+            If Answer <> "" Then Exit Do
             MsgBox("Please insert the answer for this question!", MsgBoxStyle.Information, ":P")
         Loop
 
-        If Passwort = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect", "Answer", "").ToString.ToLower Then
+        If Answer = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect", "Answer", "").ToString.ToLower Then
             MsgBox("Your new master password: " & MasterPassword, MsgBoxStyle.Exclamation, "Change the master password if you want")
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\SampleVendor\DORVEREN Password Protect\", "Password", MasterPassword)
 
